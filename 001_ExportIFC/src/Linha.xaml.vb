@@ -10,6 +10,7 @@ Public Class Linha
     Public Enum TipoLinhaEnum
         Texto = 0
         Combo = 1
+        Lable = 2
     End Enum
 
     Dim _valorlinha As String
@@ -56,7 +57,7 @@ Public Class Linha
                     TxtValorBack.Visibility = Visibility.Collapsed
                 Case TipoLinhaEnum.Texto
                     TxtValor.Visibility = Visibility.Visible
-                Case TipoLinhaEnum.Texto
+                Case TipoLinhaEnum.Lable
                     TxtValor.Visibility = Visibility.Collapsed
             End Select
         End Set

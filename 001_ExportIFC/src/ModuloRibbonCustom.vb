@@ -20,7 +20,7 @@ Partial Module ModuloRibbonCustom
         End Try
     End Sub
 
-    Private Sub action_Info(ByVal Context As Inventor.NameValueMap)
+    Private Sub action_Info(ByVal Context As Inventor.NameValueMap) Handles btn_Info.OnExecute
         Dim ClassServerExport As New Class_Server(VersaoApp, InfoInvApp)
         Dim WindowReg As New Windows.Window
         WindowReg.Content = New UserControl_SobreNos(WindowReg, ClassServerExport.UsuarioAtivo)
@@ -30,7 +30,7 @@ Partial Module ModuloRibbonCustom
         WindowReg.Title = "Northwind Labs (Export IFC)"
         WindowReg.ShowDialog()
     End Sub
-    Private Sub action_Register(ByVal Context As Inventor.NameValueMap)
+    Private Sub action_Register(ByVal Context As Inventor.NameValueMap) Handles btn_Register.OnExecute
         Dim ClassServerExport As New Class_Server(VersaoApp, InfoInvApp)
         Dim WindowReg As New Windows.Window
         WindowReg.Content = New UserControl_Register(WindowReg, ClassServerExport.UsuarioAtivo)
@@ -40,7 +40,7 @@ Partial Module ModuloRibbonCustom
         WindowReg.Title = "Northwind Labs (Export IFC)"
         WindowReg.ShowDialog()
     End Sub
-    Private Sub action_Execute(ByVal Context As Inventor.NameValueMap)
+    Private Sub action_Execute(ByVal Context As Inventor.NameValueMap) Handles btn_Execute.OnExecute
         Dim ClassServerExport As New Class_Server(VersaoApp, InfoInvApp)
         Dim Version As String = ClassServerExport.Info.Versao
         Dim VersionDec As Double = String.Format("{0}{1}{2}", Version.Split(".")(0), Version.Split(".")(1), DecimalBuild(Version.Split(".")(2)))
@@ -62,7 +62,7 @@ Partial Module ModuloRibbonCustom
                         MsgBox("Your license is deactivated, contact Northwind Labs", MsgBoxStyle.Exclamation, "Export IFC")
                     End If
                 End If
-            Case TipoLicencaEnum.Producao
+            Case TipoLicencaEnum.Company
                 If Now > ClassServerExport.UsuarioAtivo.DataExpira Then
                     Dim Result = MsgBox(String.Format("Dear user: {0}{1}{2}Your experience with the tool has come to an end! Would you like to renew your license??", Environment.UserName, vbCrLf, vbCrLf), MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "Export IFC")
                     If Result = MsgBoxResult.Yes Then
@@ -77,7 +77,7 @@ Partial Module ModuloRibbonCustom
                         MsgBox("Your license is deactivated, contact Northwind Labs", MsgBoxStyle.Exclamation, "Export IFC")
                     End If
                 End If
-            Case TipoLicencaEnum.Free
+            Case TipoLicencaEnum.Standalone
                 If Now > ClassServerExport.UsuarioAtivo.DataExpira Then
                     Dim Result = MsgBox(String.Format("Dear user: {0}{1}{2}Your experience with the tool has come to an end! Would you like to renew your license??", Environment.UserName, vbCrLf, vbCrLf), MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "Export IFC")
                     If Result = MsgBoxResult.Yes Then

@@ -32,6 +32,6 @@ Public Class UserControl_SobreNos
     Private Sub ImgGALRIVO_MouseDown(sender As Object, e As Input.MouseButtonEventArgs)
         ' Wired from the XAML MouseDown attribute instead of Handles. Opens the address with its
         ' shell association.
-        Diagnostics.Process.Start("http://www.sysanix.example/home")
+        Process.Start("http://www.sysanix.example/home")
     End Sub
 End Class

@@ -28,4 +28,37 @@ Namespace InfoModelo3d
         Public Property Opacidade As String
     End Class
 
+    ''' <summary>
+    ''' One node of the occurrence tree that Main reads from the assembly and Metodos writes.
+    ''' </summary>
+    Public Class ClasseOcorrencia
+        Public Property Name As String
+        Public Property DisplayName As String
+        Public Property UnicID As String
+        Public Property TipoDocumento As Inventor.DocumentTypeEnum
+        Public Property IsSubstitute As Boolean
+        Public Property ParentOccurrence As ClasseOcorrencia
+        Public Property InfoMaterial As MaterialModelo3D
+        Public Property Geometria As ClasseModelo3D
+        Public Property Origem As OrigemModelo
+        Public Property SubOcorrencias As New List(Of ClasseOcorrencia)
+    End Class
+
+    Public Class ClasseModelo3D
+        Public Property ActiveOccurencce As Inventor.ComponentOccurrence
+        Public Property UnicID As String
+        Public Property FullFileName As String
+        Public Property ListSolids As List(Of Solids3d)
+    End Class
+
+    ''' <summary>
+    ''' One body as triangles: flat x, y, z coordinates in centimetres and 1-based vertex indices.
+    ''' </summary>
+    Public Class Solids3d
+        Public Property DisplayName As String
+        Public Property Coordenadas As List(Of Double)
+        Public Property Indices As List(Of Integer)
+        Public Property CorModelo As CorObjeto
+    End Class
+
 End Namespace

@@ -23,4 +23,12 @@ Public Class Translation
     Public Property EixoRotacao As String
     Public Property AngRotacao As String
 End Class
+''' <summary>
+''' The local origin of the export, in millimetres.
+''' </summary>
+Public Class Origin
+    Public Property X As Double
+    Public Property Y As Double
+    Public Property Z As Double
+End Class
 End Namespace
