@@ -430,7 +430,7 @@ Friend Class Metodos
 
         'Condição para selecionar wall and windows object typer for other entities
         Dim prod = lstElementos.Find(Function(x) x.Name.Equals(Ocorrencia.Name))
-        If prod IsNot Nothing Then
+        If prod IsNot Nothing AndAlso prod.IFCElement <> "" Then
             _IfcType = prod.IFCElement
         Else
             Debug.Print("Aqui")
@@ -897,7 +897,7 @@ Friend Class Metodos
         ID += 1
         Dim ID_Aux As Integer = ID
         '#48=IFCMATERIALLAYERSET((#41),'Masonry - Brick on CMU',$);
-        IFC.Add(String.Format("#{0}=IFCMATERIALLAYERSET(({1}),'{2}');", ID, ifcMaterialLayer(ClasseDoc), ClasseDoc.InfoMaterial.NomeMaterial))
+        IFC.Add(String.Format("#{0}=IFCMATERIALLAYERSET(({1}),'{2}',$);", ID, ifcMaterialLayer(ClasseDoc), ClasseDoc.InfoMaterial.NomeMaterial))
         Return String.Format("#{0}", ID_Aux)
     End Function
 

@@ -94,6 +94,7 @@ Module ModuloSave
         XMLData.WriteElementString("IFCCheckExportHidden", ClaseInfoIFC.IncludeHiden.ToString)
         XMLData.WriteElementString("IFCCheckExportSurface", ClaseInfoIFC.IncludeSurface.ToString)
         XMLData.WriteElementString("IFCCheckExportMaterialLayer", ClaseInfoIFC.IncludeMaterialLayer.ToString)
+        XMLData.WriteElementString("IFCCheckIncludeBuildingStorey", ClaseInfoIFC.IncludeBuildingStorey.ToString)
         XMLData.WriteElementString("IFCConversionType", ClaseInfoIFC.ConversionType.ToString)
         XMLData.WriteElementString("IFCResolution", ClaseInfoIFC.Resolution.ToString)
 
@@ -168,6 +169,7 @@ Module ModuloSave
         ClasseSave.IncludeHiden = getNodeValue("/IFCData/IFCCheckExportHidden", "False")
         ClasseSave.IncludeSurface = getNodeValue("/IFCData/IFCCheckExportSurface", "False")
         ClasseSave.IncludeMaterialLayer = getNodeValue("/IFCData/IFCCheckExportMaterialLayer", "True")
+        ClasseSave.IncludeBuildingStorey = getNodeValue("/IFCData/IFCCheckIncludeBuildingStorey", "True")
         ClasseSave.ConversionType = getNodeValue("/IFCData/IFCConversionType", "Occurence Model")
         ClasseSave.Resolution = getNodeValue("/IFCData/IFCResolution", "Very High")
 
