@@ -66,6 +66,8 @@ Public Class Linha
     Dim ListaCombo As List(Of String)
     Public Property LstCombo() As List(Of String)
         Get
+            ' Filled in XAML by collection syntax, which reads the list before adding to it.
+            If ListaCombo Is Nothing Then LstCombo = New List(Of String)
             Return ListaCombo
         End Get
         Set(ByVal value As List(Of String))

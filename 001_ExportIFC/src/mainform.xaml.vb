@@ -303,7 +303,8 @@ Class MainForm
     Private Sub ListProperties(Documento As Inventor.Document)
 
         'Lista de Propriedades para listar no datagrid
-        Dim ListPropriedade() As String = My.Resources.MapProperties.Split(CType(vbCrLf, Char))
+        ' Split on CR with the LF of each CRLF taken out, as ListarOcorrencias does for EntidadesIFC.
+        Dim ListPropriedade() As String = My.Resources.MapProperties.Replace(vbLf, "").Split(CType(vbCrLf, Char))
         Dim DicPropriedades As New Dictionary(Of String, String)
         For Count = 0 To ListPropriedade.Count - 1
             ' Each map line is "Name|Type": the first part is the key, the last the unit type. A
@@ -770,7 +771,7 @@ Class MainForm
     End Sub
 
     Private Sub btnMetodo_Click(sender As Object, e As RoutedEventArgs)
-
+        Process.Start("https://www.vendor.example/services/export-ifc")
     End Sub
 
     Private Sub BordaInfoVersion_MouseDown(sender As Object, e As Input.MouseButtonEventArgs)
