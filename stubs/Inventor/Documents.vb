@@ -168,12 +168,6 @@ Public Class AssetValue
     Public Property Value As Object
 End Class
 
-Public Class Color
-    Public Property Red As Byte
-    Public Property Green As Byte
-    Public Property Blue As Byte
-End Class
-
 Public Class UserCoordinateSystems
     Inherits ColecaoInventor(Of UserCoordinateSystem)
 
