@@ -55,13 +55,12 @@ End Class
 Public Class ControlDefinitions
     Public Function AddButtonDefinition(DisplayName As String, InternalName As String, Classification As CommandTypesEnum,
                                         Optional ClientId As String = "") As ButtonDefinition
-        Return New ButtonDefinition With {.DisplayName = DisplayName, .InternalName = InternalName, .ClientId = ClientId}
+        Return New ButtonDefinition With {.DisplayName = DisplayName, .ClientId = ClientId}
     End Function
 End Class
 
 Public Class ButtonDefinition
     Public Property DisplayName As String
-    Public Property InternalName As String
     Public Property ClientId As String
     Public Event OnExecute(Context As NameValueMap)
 
