@@ -174,7 +174,7 @@ Friend Class Metodos
         ID += 1
         Dim ID_Aux As Integer = ID
         '#78= IFCAPPLICATION(#3, '2011', 'Autodesk Revit 2012 (ENU)', 'Revit');
-        IFC.Add(String.Format("#{0}=IFCAPPLICATION(#100,'{1}','Autodesk Revit 2023 (ENU)','Revit');", ID,
+        IFC.Add(String.Format("#{0}=IFCAPPLICATION({1},'{2}','Autodesk Revit 2023 (ENU)','Revit');", ID, ifcorganization(),
                               ModuleGeral.ThisApplication.ComparisonVersion))
         Return String.Format("#{0}", ID_Aux)
     End Function
@@ -334,7 +334,7 @@ Friend Class Metodos
     Function ifcperson() As String
         ID += 1
         Dim ID_Aux As Integer = ID
-        IFC.Add(String.Format("#{0}=IFCPERSON($,'','{1}',$,$,$,$,$);", ID, InfoIFC.Autor))
+        IFC.Add(String.Format("#{0}=IFCPERSON($,'',{1},$,$,$,$,$);", ID, ReadString(InfoIFC.Autor)))
         Return String.Format("#{0}", ID_Aux)
     End Function
 
@@ -782,7 +782,7 @@ Friend Class Metodos
         If ModuleGeral.IncluirMaterial Then
             NomeCor = InfoCor.NomeCor
         End If
-        IFC.Add(String.Format("#{0}=IFCSURFACESTYLE('{1}',.BOTH.,({2}));", ID, NomeCor, ifcsurfacestylerendering(InfoCor)))
+        IFC.Add(String.Format("#{0}=IFCSURFACESTYLE({1},.BOTH.,({2}));", ID, ReadString(NomeCor), ifcsurfacestylerendering(InfoCor)))
         Return String.Format("#{0}", ID_Aux)
     End Function
 
@@ -802,7 +802,7 @@ Friend Class Metodos
         ID += 1
         Dim ID_Aux As Integer = ID
         'Definir Nome da Cor
-        IFC.Add(String.Format("#{0}=IFCCOLOURRGB('{1}',{2},{3},{4});", ID_Aux, InfoCor.NomeCor, InfoCor.R, InfoCor.G, InfoCor.B))
+        IFC.Add(String.Format("#{0}=IFCCOLOURRGB({1},{2},{3},{4});", ID_Aux, ReadString(InfoCor.NomeCor), InfoCor.R, InfoCor.G, InfoCor.B))
         Return String.Format("#{0}", ID_Aux)
     End Function
 
@@ -827,7 +827,7 @@ Friend Class Metodos
     Private Function ifcPropertySet(Propriedades As List(Of PropriedadeArquivos.ClassePropriedadeArquivos)) As String
         ID += 1
         Dim ID_Aux As Integer = ID
-        IFC.Add(String.Format("#{0}=IFCPROPERTYSET('{1}',{2},'{3}',$,({4}));", ID_Aux, rndString, IDOwnerHistory, Main.NomeAbaPropriedades,
+        IFC.Add(String.Format("#{0}=IFCPROPERTYSET('{1}',{2},{3},$,({4}));", ID_Aux, rndString, IDOwnerHistory, ReadString(Main.NomeAbaPropriedades),
                               String.Join(",", {ifcPropertySingleValue(Propriedades)})))
         Return String.Format("#{0}", ID_Aux)
     End Function
@@ -897,7 +897,7 @@ Friend Class Metodos
         ID += 1
         Dim ID_Aux As Integer = ID
         '#48=IFCMATERIALLAYERSET((#41),'Masonry - Brick on CMU',$);
-        IFC.Add(String.Format("#{0}=IFCMATERIALLAYERSET(({1}),'{2}',$);", ID, ifcMaterialLayer(ClasseDoc), ClasseDoc.InfoMaterial.NomeMaterial))
+        IFC.Add(String.Format("#{0}=IFCMATERIALLAYERSET(({1}),{2},$);", ID, ifcMaterialLayer(ClasseDoc), ReadString(ClasseDoc.InfoMaterial.NomeMaterial)))
         Return String.Format("#{0}", ID_Aux)
     End Function
 
@@ -906,8 +906,8 @@ Friend Class Metodos
         ID += 1
         Dim ID_Aux As Integer = ID
         '#41=IFCMATERIALLAYER(#17,0.3048,$,'Plywood','Plywood Layer [1]','Layers',$),	Fonte:IFC4
-        IFC.Add(String.Format("#{0}=IFCMATERIALLAYER({1},{2},$,'{3}','{4}','{5}',$);", ID, ifcMaterial(ClasseDoc), ClasseDoc.InfoMaterial.Espessura,
-                                                    ClasseDoc.InfoMaterial.NomeMaterial, ClasseDoc.InfoMaterial.NomeAparencia, ClasseDoc.InfoMaterial.NomeCategoria))
+        IFC.Add(String.Format("#{0}=IFCMATERIALLAYER({1},{2},$,{3},{4},{5},$);", ID, ifcMaterial(ClasseDoc), ClasseDoc.InfoMaterial.Espessura,
+                                                    ReadString(ClasseDoc.InfoMaterial.NomeMaterial), ReadString(ClasseDoc.InfoMaterial.NomeAparencia), ReadString(ClasseDoc.InfoMaterial.NomeCategoria)))
         Return String.Format("#{0}", ID_Aux)
     End Function
 
@@ -920,7 +920,7 @@ Friend Class Metodos
         ID += 1
         Dim ID_Aux As Integer = ID
         '#26=IFCMATERIAL('Plywood');    Fonte:IFC4
-        IFC.Add(String.Format("#{0}=IFCMATERIAL('{1}');", ID_Aux, NomeMaterial))
+        IFC.Add(String.Format("#{0}=IFCMATERIAL({1});", ID_Aux, ReadString(NomeMaterial)))
         Return String.Format("#{0}", ID_Aux)
     End Function
 
@@ -933,8 +933,8 @@ Friend Class Metodos
         IFC.Insert(0, "ISO-10303-21;")
         IFC.Insert(1, "HEADER;")
         IFC.Insert(2, "FILE_DESCRIPTION(('ViewDefinition [CoordinationView]','ExchangeRequirement []'),'2;1');")
-        IFC.Insert(3, String.Format("FILE_NAME('{0}', '{1}', ('{2}'), ('buildingSMART International'), 'Export IFC - {3}', 'galriVo Tecnologia', '{4}');",
-                                    InfoIFC.NomeArquivo, Now, InfoIFC.Autor, InfoIFC.VersaoApp, InfoIFC.Autor))
+        IFC.Insert(3, String.Format("FILE_NAME({0}, '{1}', ({2}), ('buildingSMART International'), 'Export IFC - {3}', 'galriVo Tecnologia', {4});",
+                                    ReadString(InfoIFC.NomeArquivo), Now, ReadString(InfoIFC.Autor), InfoIFC.VersaoApp, ReadString(InfoIFC.Autor)))
         ' Uses the enum's Description, or its name when it has none, with spaces removed, e.g.
         ' "IFC 4" becomes "IFC4".
         IFC.Insert(4, String.Format("FILE_SCHEMA(('{0}'));", GetDescription(InfoIFC.FormatoIFC).Replace(" ", "")))

@@ -16,7 +16,7 @@ Public Class ExportTests
             .CorModelo = New CorObjeto With {.R = convertRGB(255), .G = convertRGB(80), .B = convertRGB(0), .NomeCor = "Red", .Opacidade = "0"}}
         Return New ClasseOcorrencia With {.Name = Nome, .DisplayName = Nome, .UnicID = Arquivo,
             .TipoDocumento = Inventor.DocumentTypeEnum.kPartDocumentObject,
-            .InfoMaterial = New MaterialModelo3D With {.NomeMaterial = "Steel", .NomeAparencia = "Steel", .NomeCategoria = "Metal", .Espessura = "0"},
+            .InfoMaterial = New MaterialModelo3D With {.NomeMaterial = "Painter's Aço", .NomeAparencia = "Steel", .NomeCategoria = "Metal", .Espessura = "0"},
             .Origem = New OrigemModelo With {.X = 100, .Y = 200, .Z = 300, .VetorX = {0, 1, 0}, .VetorY = {-1, 0, 0}, .VetorZ = {0, 0, 1}},
             .Geometria = New ClasseModelo3D With {.UnicID = Arquivo, .FullFileName = Arquivo, .ListSolids = New List(Of Solids3d) From {Solido}}}
     End Function
@@ -82,6 +82,8 @@ Public Class ExportTests
         Assert.Equal("ISO-10303-21;", IFC(0))
         Assert.Contains("FILE_SCHEMA(('IFC4'));", IFC)
         Assert.StartsWith("#100=IFCPROJECT('", Linha(IFC, "IFCPROJECT"))
+        Dim Desenvolvedor = Linha(IFC, "IFCAPPLICATION").Split({"IFCAPPLICATION("}, StringSplitOptions.None)(1).Split(","c)(0)
+        Assert.StartsWith(Desenvolvedor & "=IFCORGANIZATION(", IFC.First(Function(l) l.StartsWith(Desenvolvedor & "=")))
         Dim Numeros = IFC.Where(Function(l) l.StartsWith("#")).Select(Function(l) CInt(Numero(l).Substring(1))).ToList()
         Assert.Equal(Numeros.OrderBy(Function(n) n).Distinct(), Numeros)
         Dim Faces = IFC.Where(Function(l) l.Contains("=IFCTRIANGULATEDFACESET(")).ToList()
@@ -130,7 +132,8 @@ Public Class ExportTests
         Assert.EndsWith("," & Numero(Linha(IFC, "IFCBUILDING")) & ");", Linha(IFC, "IFCRELCONTAINEDINSPATIALSTRUCTURE"))
         Dim Camadas = IFC.Where(Function(l) l.Contains("=IFCMATERIALLAYERSET(")).ToList()
         Assert.Equal(2, Camadas.Count)
-        Assert.EndsWith(",'Steel',$);", Camadas(0))
+        Assert.EndsWith(",'Painter\X\27s A\X\E7o',$);", Camadas(0))
+        Assert.Contains("=IFCMATERIAL('Painter\X\27s A\X\E7o');", String.Join(vbLf, IFC))
         Assert.Contains("=IFCMATERIALLAYER(", String.Join(vbLf, IFC))
         Assert.Contains("(" & Numero(Laje) & "),", IFC.Last(Function(l) l.Contains("=IFCRELASSOCIATESMATERIAL(")))
     End Sub
