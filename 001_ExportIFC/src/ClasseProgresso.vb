@@ -26,9 +26,10 @@ Public Class ClasseProgresso
             Controle.BarraProgresso.IsIndeterminate = True
             Controle.txtProcess.Text = "Few minutes left"
             Controle.txtSubProcess.Text = "Please wait"
+        Else
+            Controle.BarraProgresso.IsIndeterminate = False
         End If
         Controle.txtPercBarra.Text = $"{Progresso}%"
-        Controle.BarraProgresso.IsIndeterminate = False
         Controle.BarraProgresso.Value = Progresso
     End Sub
 End Class

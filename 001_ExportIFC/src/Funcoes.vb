@@ -133,11 +133,12 @@ Module Funcoes
         Dim result As New StringBuilder()
         For Each c As Char In input
             Select Case c
-                ' Apostrophes, double quotes and characters from 128 up are written as "\X\"
-                ' plus hex: é gives "\X\E9" and ' gives "\X\27".
+                ' Apostrophes, double quotes and characters from 128 to 255 are written as "\X\"
+                ' plus two hex digits: é gives "\X\E9" and ' gives "\X\27". Characters above 255
+                ' take four between "\X2\" and "\X0\": € gives "\X2\20AC\X0\".
                 Case "'"c, """"c, ChrW(128) To ChrW(65535)
                     Dim hexCode = AscW(c).ToString("X2")
-                    result.Append("\X\" & hexCode)
+                    result.Append(If(AscW(c) > 255, "\X2\" & AscW(c).ToString("X4") & "\X0\", "\X\" & hexCode))
                 Case Else
                     result.Append(c)
             End Select

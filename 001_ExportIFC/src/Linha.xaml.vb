@@ -56,7 +56,10 @@ Public Class Linha
                     TxtValor.Visibility = Visibility.Collapsed
                     TxtValorBack.Visibility = Visibility.Collapsed
                 Case TipoLinhaEnum.Texto
+                    ' Also undoes Combo: the list hides and the hint box follows the value again.
+                    CmbValor.Visibility = Visibility.Collapsed
                     TxtValor.Visibility = Visibility.Visible
+                    ValorLinha = _valorlinha
                 Case TipoLinhaEnum.Lable
                     TxtValor.Visibility = Visibility.Collapsed
             End Select

@@ -237,7 +237,13 @@ Public Class Main
                 Dim VectorX As Inventor.Vector = Nothing
                 Dim VectorY As Inventor.Vector = Nothing
                 Dim VectorZ As Inventor.Vector = Nothing
-                occ.Transformation.GetCoordinateSystem(Origin, VectorX, VectorY, VectorZ)
+                ' The vertices stay in part coordinates, so a named user coordinate system moves the
+                ' placement: the occurrence transform followed by the inverse of the UCS.
+                Dim Colocacao As Inventor.Matrix = occ.Transformation
+                If Not TransformMontagem.Name = "" Then
+                    Colocacao.TransformBy(GetMatrixUCS())
+                End If
+                Colocacao.GetCoordinateSystem(Origin, VectorX, VectorY, VectorZ)
                 ' Inventor API lengths are in centimetres, and the factor 10 gives millimetres;
                 ' for example 2.5 becomes 25. The axis vectors are unit directions and are not
                 ' scaled.
@@ -468,8 +474,9 @@ Public Class Main
                                         oPoint.TransformBy(MatixDesociadoConjunto)
                                     End If
                                     ' Applied after the occurrence transform, so points end up
-                                    ' relative to the named user coordinate system.
-                                    If Not TransformMontagem.Name = "" Then
+                                    ' relative to the named user coordinate system. In Model mode
+                                    ' ReadOccurrence applies it to the placement instead.
+                                    If Not TransformMontagem.Name = "" And ClassConfig.ExportDef = ClassConfigExport.ExportDefinition.Assembly Then
                                         oPoint.TransformBy(GetMatrixUCS())
                                     End If
                                     ' Precision 5 keeps the raw values. Any other value rounds
@@ -542,7 +549,9 @@ Public Class Main
                         Dim oPoint As Inventor.Point = TransientGeometry.CreatePoint(VetorVertices(i), VetorVertices(i + 1), VetorVertices(i + 2))
 
                         Dim oPointCopy As Inventor.Point = oPoint.Copy
-                        If Not TransformMontagem.Name = "" Then
+                        ' Only assembly coordinates are moved here; in Model mode the UCS goes into
+                        ' the placement (ReadOccurrence).
+                        If Not TransformMontagem.Name = "" And ClassConfig.ExportDef = ClassConfigExport.ExportDefinition.Assembly Then
                             oPointCopy.TransformBy(GetMatrixUCS())
                         End If
 

@@ -811,7 +811,7 @@ Friend Class Metodos
 #Region "Relação entre Proxy e building"
 
     Private Sub ifcrelcontainedinspatialstructure(ListaProxys As List(Of String), IDConteudo As String)
-        IFC.Add(String.Format("#{0}=IFCRELCONTAINEDINSPATIALSTRUCTURE('{1}',$,'Physical model',$,({2}),{3});", ID + 1, rndString, String.Join(",", ListaProxy), IDConteudo))
+        IFC.Add(String.Format("#{0}=IFCRELCONTAINEDINSPATIALSTRUCTURE('{1}',{2},'Physical model',$,({3}),{4});", ID + 1, rndString, IDOwnerHistory, String.Join(",", ListaProxy), IDConteudo))
     End Sub
 
 #End Region
@@ -877,6 +877,8 @@ Friend Class Metodos
                     infoPropriedades = String.Format("'{0}',$,IFCLABEL('{1}'),$", Propriedade, Valor)
             End Select
         Catch ex As Exception
+            ' A measure whose value is not a number is written as text, so no empty entity is left.
+            infoPropriedades = String.Format("{0},$,IFCLABEL({1}),$", ReadString(ClasseProp.PropriedadeAlterada), ReadString(ClasseProp.Valor))
         End Try
         Return infoPropriedades
     End Function

@@ -41,27 +41,27 @@ Module ModuloSave
         XMLData.WriteStartElement("IFCProperties")
         XMLData.WriteElementString("IFCTABName", ClaseInfoIFC.IFCTabName)
 
-        ' A list that is Nothing omits the container element. An empty list still writes an empty
-        ' container.
+        ' Both containers are always written, empty for a list that is Nothing, since LeituraDados
+        ' reads them by position.
+        XMLData.WriteStartElement("IFCPropertiesStandard")
         If ClaseInfoIFC.IFCPropertiesStandard IsNot Nothing Then
-            XMLData.WriteStartElement("IFCPropertiesStandard")
 
             For Each oItemStdProp As ClasseInfoSave.IFCPropStandard In ClaseInfoIFC.IFCPropertiesStandard
                 ' The property name becomes the element name. On load each hyphen in it turns into
                 ' a space, so "Part-Number" is read back as "Part Number".
                 XMLData.WriteElementString(oItemStdProp.Name, oItemStdProp.Value)
             Next
-            XMLData.WriteEndElement()
         End If
+        XMLData.WriteEndElement()
 
+        XMLData.WriteStartElement("IFCPropertiesCustom")
         If ClaseInfoIFC.IFCPropertiesCustom IsNot Nothing Then
-            XMLData.WriteStartElement("IFCPropertiesCustom")
             For Each oItemCustomProp As ClasseInfoSave.IFCPropCustom In ClaseInfoIFC.IFCPropertiesCustom
                 ' For custom properties, Type is stored as the element text.
                 XMLData.WriteElementString(oItemCustomProp.Name, oItemCustomProp.Type)
             Next
-            XMLData.WriteEndElement()
         End If
+        XMLData.WriteEndElement()
         XMLData.WriteEndElement()
 
         XMLData.WriteStartElement("IFCOptions")

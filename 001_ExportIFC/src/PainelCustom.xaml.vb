@@ -62,6 +62,7 @@ Public Class PainelCustom
         W.Win.Content = PropCustom
         W.Win.ShowDialog()
         lst_PropriedadesCustom.Children.Clear()
+        geral_listaPropCustom.Clear()
         ' Existing rows are replaced by whatever ListaCustom holds once the dialog closes. Every
         ' loaded name gets the type "Texto".
         For Each propCustomer In PropCustom.ListaCustom
@@ -85,6 +86,8 @@ Public Class PainelCustom
         ' PropriedadeCustom, so changing the row's XAML nesting breaks this cast.
         Dim linhaProp As PropriedadeCustom = sender.parent.parent
         lst_PropriedadesCustom.Children.Remove(linhaProp)
+        ' Its name leaves the list too, so it can be added again.
+        geral_listaPropCustom.Remove(linhaProp.NomePropriedade.ToLower)
     End Sub
 
     Private Sub txt_Prop_TextChanged(sender As Object, e As Windows.Controls.TextChangedEventArgs) Handles txt_Prop.TextChanged
@@ -97,6 +100,7 @@ Public Class PainelCustom
 
     Private Sub BtnClear_Click(sender As Object, e As Windows.RoutedEventArgs) Handles BtnClear.Click
         lst_PropriedadesCustom.Children.Clear()
+        geral_listaPropCustom.Clear()
         bordaPropriedades.Visibility = Windows.Visibility.Hidden
     End Sub
 

@@ -26,7 +26,7 @@ Public Class WindowPropCustom
                                           ' AllReferencedDocuments already includes nested
                                           ' documents, so no recursion is needed here.
                                           For Each Document As Inventor.Document In Doc.AllReferencedDocuments
-                                              PreencheLista(Document.PropertySets, Document.DisplayName)
+                                              PreencheLista(Document.PropertySets, Document.FullFileName)
                                           Next
 
                                           ' Controls belong to the UI thread, so updates go
@@ -55,19 +55,19 @@ Public Class WindowPropCustom
     Private Sub ListaTarefas(ByVal Doc As Inventor.Document)
         Try
             'Lista sem repetir (modo até mais simples e direto, mas mais lento)
-            PreencheLista(Doc.PropertySets, Doc.DisplayName)
+            PreencheLista(Doc.PropertySets, Doc.FullFileName)
             For Each Occ As ComponentOccurrence In Doc.ComponentDefinition.Occurrences
                 If Not Occ.Suppressed Then
                     Select Case Occ.Definition.Type
                         Case ObjectTypeEnum.kVirtualComponentDefinitionObject
                             PreencheLista(Occ.Definition.PropertySets, Occ.Definition.DisplayName)
                         Case ObjectTypeEnum.kAssemblyComponentDefinitionObject
-                            PreencheLista(Occ.Definition.Document.PropertySets, Occ.Definition.Document.DisplayName)
+                            PreencheLista(Occ.Definition.Document.PropertySets, Occ.Definition.Document.FullFileName)
                             For Each SubOcc As ComponentOccurrence In Occ.SubOccurrences
                                 ListaTarefas(SubOcc.Definition.Document)
                             Next
                         Case ObjectTypeEnum.kPartComponentDefinitionObject
-                            PreencheLista(Occ.Definition.Document.PropertySets, Occ.Definition.Document.DisplayName)
+                            PreencheLista(Occ.Definition.Document.PropertySets, Occ.Definition.Document.FullFileName)
                     End Select
                 End If
             Next
@@ -76,7 +76,8 @@ Public Class WindowPropCustom
         End Try
     End Sub
     Private Sub PreencheLista(ByVal PropertSetDoc As PropertySets, ByVal NomeArquivo As String)
-        '
+        ' Each file is read once. Callers pass the full file name, so documents of the same name in
+        ' different folders are both read; a virtual component has no file and passes its name.
         If ListaParalelaArquivos.Contains(NomeArquivo) Then Return
         ListaParalelaArquivos.Add(NomeArquivo)
         '

@@ -127,10 +127,11 @@ Class MainForm
         Main.TransformMontagem = New Transform.TransformAssembly
         If CheckCorrecao.IsChecked Then
             ' Multiplying the text by 1 forces a numeric conversion under the current culture, and
-            ' CType turns it back into text. Since '.' is first rewritten as ',', a comma-decimal
-            ' culture reads "12.5" as 12.5. Non-numeric text throws InvalidCastException, which
-            ' nothing here catches.
-            Main.TransformMontagem.Trans = New Transform.Translation With {.X = CType(txt_TranslacaoX.Text.Replace(".", ",") * 1, String), .Y = CType(txt_TranslacaoY.Text.Replace(".", ",") * 1, String), .Z = CType(txt_TranslacaoZ.Text.Replace(".", ",") * 1, String), .EixoRotacao = cmbEixoRotacao.Text, .AngRotacao = txt_AngRotacao.Text}
+            ' CType turns it back into text. Since '.' is first rewritten as the culture's decimal
+            ' separator, "12.5" reads as 12.5 in any culture. Non-numeric text throws
+            ' InvalidCastException, which nothing here catches.
+            Dim VirgPt As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
+            Main.TransformMontagem.Trans = New Transform.Translation With {.X = CType(txt_TranslacaoX.Text.Replace(".", VirgPt) * 1, String), .Y = CType(txt_TranslacaoY.Text.Replace(".", VirgPt) * 1, String), .Z = CType(txt_TranslacaoZ.Text.Replace(".", VirgPt) * 1, String), .EixoRotacao = cmbEixoRotacao.Text, .AngRotacao = txt_AngRotacao.Text}
         End If
         If CheckDefinePonto.IsChecked Then
             ' Only the UCS filter sets an origin here, fixed at 0,0,0 with the UCS identified by
@@ -513,7 +514,7 @@ Class MainForm
                 ' Handlers are detached while settings are applied. Otherwise setting cmbFiltro
                 ' would zero the position labels or reload the first UCS over the imported origin,
                 ' and setting cmbResolution would toggle StackTolerance before it is set below. If
-                ' anything in this block throws, the catch does not reattach them.
+                ' anything in this block throws, the catch reattaches them.
                 RemoverEventos()
                 Dim Save As ClasseInfoSave = ModuloSave.LeituraDados(OpenFile.FileName)
                 'Imports StackPropertiesIFC---------------------------------------------------------------------------------------------------------
@@ -597,6 +598,10 @@ Class MainForm
                 CriarEventos()
             End If
         Catch ex As Exception
+            ' Detached first, so they are attached once whether or not the error came before
+            ' RemoverEventos.
+            RemoverEventos()
+            CriarEventos()
             MsgBox(ex.Message, MsgBoxStyle.Critical, "galriVo Export IFC")
         End Try
     End Sub
@@ -637,7 +642,7 @@ Class MainForm
                 Dim Orig As ClasseInfoSave.IFCOrigem = Nothing
                 If CheckDefinePonto.IsChecked Then Orig = New ClasseInfoSave.IFCOrigem With {.X = lblPosX.Text, .Y = lblPosY.Text, .Z = lblPosZ.Text, .Filter = cmbFiltro.Text}
                 'Coleta Todos os Dados a serem exportados
-                Dim ClasseSalva As ClasseInfoSave = New ClasseInfoSave With {.IFCFormat = CType(CType(StackPropertiesIFC.Children(0), Linha).CmbValor, ComboBox).SelectedIndex, .IFCProject = CType(CType(StackPropertiesIFC.Children(1), Linha).TxtValor, TextBox).Text, .IFCProjectDescription = CType(CType(StackPropertiesIFC.Children(2), Linha).TxtValor, TextBox).Text, .IFCSite = CType(CType(StackPropertiesIFC.Children(3), Linha).TxtValor, TextBox).Text, .IFCSiteDescription = CType(CType(StackPropertiesIFC.Children(4), Linha).TxtValor, TextBox).Text, .IFCBuilding = CType(CType(StackPropertiesIFC.Children(5), Linha).TxtValor, TextBox).Text, .IFCBuildingDescrption = CType(CType(StackPropertiesIFC.Children(6), Linha).TxtValor, TextBox).Text, .IFCBuildingStorey = CType(CType(StackPropertiesIFC.Children(7), Linha).TxtValor, TextBox).Text, .IFCBuildingStoreyDescrption = CType(CType(StackPropertiesIFC.Children(8), Linha).TxtValor, TextBox).Text, .IncludeBuildingStorey = CheckIncludeBuildingStorey.IsChecked, .IFCPropertiesStandard = ListPropStandard, .IFCPropertiesCustom = ListPropCustom, .IFCTabName = CType(CType(GridProp.Children(0), Linha).TxtValor, TextBox).Text, .IFCTransform = Trans, .IFCAssemblyOrigem = Orig, .IncludeHiden = CheckHidden.IsChecked, .IncludePhanton = CheckPhanton.IsChecked, .IncludeReference = CheckReference.IsChecked, .IncludeSurface = CheckWorkSurface.IsChecked, .IncludeMaterialLayer = CheckMaterialLayer.IsChecked, .Tolerance = CType(txtToleranceConversion.Text.Replace(".", ","), Double), .ConversionType = cmbColorsModel.Text, .Resolution = cmbResolution.Text}
+                Dim ClasseSalva As ClasseInfoSave = New ClasseInfoSave With {.IFCFormat = CType(CType(StackPropertiesIFC.Children(0), Linha).CmbValor, ComboBox).SelectedIndex, .IFCProject = CType(CType(StackPropertiesIFC.Children(1), Linha).TxtValor, TextBox).Text, .IFCProjectDescription = CType(CType(StackPropertiesIFC.Children(2), Linha).TxtValor, TextBox).Text, .IFCSite = CType(CType(StackPropertiesIFC.Children(3), Linha).TxtValor, TextBox).Text, .IFCSiteDescription = CType(CType(StackPropertiesIFC.Children(4), Linha).TxtValor, TextBox).Text, .IFCBuilding = CType(CType(StackPropertiesIFC.Children(5), Linha).TxtValor, TextBox).Text, .IFCBuildingDescrption = CType(CType(StackPropertiesIFC.Children(6), Linha).TxtValor, TextBox).Text, .IFCBuildingStorey = CType(CType(StackPropertiesIFC.Children(7), Linha).TxtValor, TextBox).Text, .IFCBuildingStoreyDescrption = CType(CType(StackPropertiesIFC.Children(8), Linha).TxtValor, TextBox).Text, .IncludeBuildingStorey = CheckIncludeBuildingStorey.IsChecked, .IFCPropertiesStandard = ListPropStandard, .IFCPropertiesCustom = ListPropCustom, .IFCTabName = CType(CType(GridProp.Children(0), Linha).TxtValor, TextBox).Text, .IFCTransform = Trans, .IFCAssemblyOrigem = Orig, .IncludeHiden = CheckHidden.IsChecked, .IncludePhanton = CheckPhanton.IsChecked, .IncludeReference = CheckReference.IsChecked, .IncludeSurface = CheckWorkSurface.IsChecked, .IncludeMaterialLayer = CheckMaterialLayer.IsChecked, .Tolerance = CType(txtToleranceConversion.Text.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator), Double), .ConversionType = cmbColorsModel.Text, .Resolution = cmbResolution.Text}
                 'Envia salva para o serizalizador
                 ModuloSave.SalvarDados(SaveFile.FileName, ClasseSalva)
             End If

@@ -51,6 +51,19 @@ Public Class Matrix
         Cell = inv
     End Sub
 
+    ''' <summary>This placement followed by Matrix: Matrix times this.</summary>
+    Public Sub TransformBy(Matrix As Matrix)
+        Dim r(3, 3) As Double
+        For i = 0 To 3
+            For j = 0 To 3
+                For k = 0 To 3
+                    r(i, j) += Matrix.Cell(i, k) * Cell(k, j)
+                Next
+            Next
+        Next
+        Cell = r
+    End Sub
+
     Public Sub GetCoordinateSystem(ByRef Origin As Point, ByRef XAxis As Vector, ByRef YAxis As Vector, ByRef ZAxis As Vector)
         Origin = New Point With {.X = Cell(0, 3), .Y = Cell(1, 3), .Z = Cell(2, 3)}
         XAxis = New Vector With {.X = Cell(0, 0), .Y = Cell(1, 0), .Z = Cell(2, 0)}

@@ -16,7 +16,6 @@ Public Class SettingsTests
             .IncludeMaterialLayer = False, .IncludeBuildingStorey = False, .ConversionType = "Colors", .Resolution = "Custom"}
         ModuloSave.SalvarDados(Arquivo, Salva)
         Dim Lida = ModuloSave.LeituraDados(Arquivo)
-        IO.File.Delete(Arquivo)
 
         Assert.Equal({"1", "Plant", "New plant", "Site", "North", "Hall", "Main hall", "Ground", "Level 0", "Northwind"},
                      {Lida.IFCFormat, Lida.IFCProject, Lida.IFCProjectDescription, Lida.IFCSite, Lida.IFCSiteDescription, Lida.IFCBuilding,
@@ -28,6 +27,14 @@ Public Class SettingsTests
         Assert.Equal(0.005, Lida.Tolerance)
         Assert.Equal({True, True, True, True, False, False}, {Lida.IncludePhanton, Lida.IncludeReference, Lida.IncludeHiden, Lida.IncludeSurface, Lida.IncludeMaterialLayer, Lida.IncludeBuildingStorey})
         Assert.Equal({"Colors", "Custom"}, {Lida.ConversionType, Lida.Resolution})
+
+        ' A list left as Nothing still writes its container, so the other list is read in place.
+        Salva.IFCPropertiesStandard = Nothing
+        ModuloSave.SalvarDados(Arquivo, Salva)
+        Lida = ModuloSave.LeituraDados(Arquivo)
+        IO.File.Delete(Arquivo)
+        Assert.Null(Lida.IFCPropertiesStandard)
+        Assert.Equal("Cost Center=Texto", String.Join(";", Lida.IFCPropertiesCustom.Select(Function(p) p.Name & "=" & p.Type)))
     End Sub
 
     <Fact>
