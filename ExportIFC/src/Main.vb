@@ -41,8 +41,6 @@ Public Class Main
         ThisApplication = InventorApp
         MontagemPrincipal = ActiveAssembly
 
-        ClassePropriedadeModelos = ClasseProp
-
         Porcentagem = 0
         TotalOcc = 0
 
@@ -96,8 +94,8 @@ Public Class Main
 
         ' Root node named after the assembly; NovaEstrutura hangs the top-level occurrences under
         ' it.
-        Dim TextObjectModel As New InfoModelo3d.ClasseOcorrencia With {.DisplayName = ActiveAssembly.DisplayName}
-        NovaEstrutura(ActiveAssembly.ComponentDefinition.Occurrences, TextObjectModel)
+        Dim EstruturaMontagem As New InfoModelo3d.ClasseOcorrencia With {.DisplayName = ActiveAssembly.DisplayName}
+        NovaEstrutura(ActiveAssembly.ComponentDefinition.Occurrences, EstruturaMontagem)
         Dim fim = Now
         Dim resultado As TimeSpan = fim - inicio
 
@@ -114,7 +112,7 @@ Public Class Main
         'Realiza as funções para escrever o arquivo IFC
         If TotalOcc > 0 Then
             ' Entries from the local report are appended after the ones Metodos produced itself.
-            Dim met As New Metodos(TextObjectModel, ListaOcorrenciasAssembly, C_InfoExportIFC, ElementosIFC, TotalOcc, incluirStorey)
+            Dim met As New Metodos(EstruturaMontagem, ListaOcorrenciasAssembly, C_InfoExportIFC, ElementosIFC, TotalOcc, incluirStorey)
             Funcoes.ReportStep(RelatorioLocal, "Finishing to record the IFC file")
             ArquivoIFC = met.IFC
             met.Report.ListaArquivosExcluidos.AddRange(RelatorioLocal.ListaArquivosExcluidos)
@@ -447,13 +445,12 @@ Public Class Main
                         Dim ArrayofSurfaceBodies = From t As Inventor.SurfaceBody In oWrkSurf.SurfaceBodies.OfType(Of Inventor.SurfaceBody)()
                                                    Where t.Name.Equals(oSb.Name)
 
-                        Dim SurfaceisInvisible As Boolean = True
+                        Dim SurfaceIsVisible As Boolean = True
                         If ArrayofSurfaceBodies.Count > 0 Then
-                            SurfaceisInvisible = ArrayofSurfaceBodies(0).Visible
+                            SurfaceIsVisible = ArrayofSurfaceBodies(0).Visible
                         End If
 
-                        ' The flag holds the Visible value, so only visible bodies are faceted.
-                        If SurfaceisInvisible Then
+                        If SurfaceIsVisible Then
                             Dim VectSolidVertices As New List(Of Double)
                             Dim VectSolidIndices As New List(Of Integer)
                             'Calcula os facets de uma superficie
@@ -470,8 +467,7 @@ Public Class Main
                                     ' because DefineLeituraSurfaces already returns them in
                                     ' assembly context.
                                     If ClassConfig.ExportDef = ClassConfigExport.ExportDefinition.Assembly Then
-                                        Dim MatixDesociadoConjunto = Occurrence.Transformation
-                                        oPoint.TransformBy(MatixDesociadoConjunto)
+                                        oPoint.TransformBy(Occurrence.Transformation)
                                     End If
                                     ' Applied after the occurrence transform, so points end up
                                     ' relative to the named user coordinate system. In Model mode
@@ -501,16 +497,14 @@ Public Class Main
                                 Next
                             End If
 
-                            Dim SurfaceISolid As String = "0.0"
                             ' Surfaces not treated as solids get a fixed colour with opacity
                             ' "0.5". Otherwise the occurrence colour is used.
                             If SurfaceSolid = False Then
-                                SurfaceISolid = "0.5"
                                 ListaSolidos3d.Add(New InfoModelo3d.Solids3d With {
                                     .DisplayName = oSb.Name,
                                     .Coordenadas = VectSolidVertices.ToList(),
                                     .Indices = VectSolidIndices.ToList(),
-                                    .CorModelo = New InfoModelo3d.CorObjeto() With {.R = convertRGB(255), .G = convertRGB(165), .B = convertRGB(0), .NomeCor = "Surface Color", .Opacidade = SurfaceISolid}
+                                    .CorModelo = New InfoModelo3d.CorObjeto() With {.R = convertRGB(255), .G = convertRGB(165), .B = convertRGB(0), .NomeCor = "Surface Color", .Opacidade = "0.5"}
                                                   })
                             Else
                                 ListaSolidos3d.Add(New InfoModelo3d.Solids3d With {
@@ -537,8 +531,8 @@ Public Class Main
             End If
 
             ' A body with no vertices is still added, with empty coordinate and index lists.
-            Dim SurfaceisInvisible As Boolean = oSb.Visible
-            If SurfaceisInvisible Then
+            Dim SurfaceIsVisible As Boolean = oSb.Visible
+            If SurfaceIsVisible Then
                 Dim VectSolidVertices As New List(Of Double)
                 Dim VectSolidIndices As New List(Of Integer)
                 'Calcula os facets de cada superficie exportada, de acordo com a ocorrencia pai
