@@ -44,13 +44,13 @@ Friend Class Metodos
         ' fields, so these calls must stay ahead of them.
         ifcproject()
         ifcSite()
-        ifcrelaggreates(String.Format("{0}", IDProject), String.Format("{0}", IDSite))
+        ifcrelaggreates(IDProject, IDSite)
         ifcbuilding()
-        ifcrelaggreates(String.Format("{0}", IDSite), String.Format("{0}", IDBuilding))
+        ifcrelaggreates(IDSite, IDBuilding)
         Dim IdLocComposition = IDBuilding
         If incluirStorey Then
             ifcbuildingStorey()
-            ifcrelaggreates(String.Format("{0}", IDBuilding), String.Format("{0}", IDBuildingStorey))
+            ifcrelaggreates(IDBuilding, IDBuildingStorey)
             IdLocComposition = IDBuildingStorey
         End If
         ReportStep(Report, "Create IFC Models")
@@ -70,7 +70,7 @@ Friend Class Metodos
                 If ProcessoCancelado() Then Exit Sub
                 If Occ.SubOcorrencias.Count > 0 Then
                     If ProcessoCancelado() Then Exit Sub
-                    Dim IFCAssembly = String.Format("{0}", ifcElementAssembly(Occ))
+                    Dim IFCAssembly = ifcElementAssembly(Occ)
                     ' The assembly is written before its children, so it gets the lower number.
                     ifcrelaggreates(IFCAssembly, String.Join(",", ListaSubOcc(Occ.SubOcorrencias)))
                     ' Only top-level elements go into ListaProxy and so into the spatial
@@ -82,7 +82,7 @@ Friend Class Metodos
                     ' A part with no solids writes nothing and is left out of the model without a
                     ' report entry.
                     If Occ.Geometria.ListSolids.Count > 0 Then
-                        ListaProxy.Add(String.Format("{0}", ifcbuildingelementproxy(Occ)))
+                        ListaProxy.Add(ifcbuildingelementproxy(Occ))
                     End If
                 End If
             Catch ex As Exception
@@ -117,12 +117,12 @@ Friend Class Metodos
             Cont += 1
             If Occ IsNot Nothing Then
                 If Occ.SubOcorrencias.Count > 0 Then
-                    Dim IFCAssembly = String.Format("{0}", ifcElementAssembly(Occ))
+                    Dim IFCAssembly = ifcElementAssembly(Occ)
                     ifcrelaggreates(IFCAssembly, String.Join(",", ListaSubOcc(Occ.SubOcorrencias)))
                     Lista.Add(IFCAssembly)
                 Else
                     If Occ.Geometria.ListSolids.Count > 0 Then
-                        Lista.Add(String.Format("{0}", ifcbuildingelementproxy(Occ)))
+                        Lista.Add(ifcbuildingelementproxy(Occ))
                     End If
                 End If
             End If
@@ -386,7 +386,6 @@ Friend Class Metodos
         If IsNothing(cartesianPts) Then Return "$"
         ID += 1
         Dim ID_Aux As Integer = ID
-        Dim d As String = cartesianPts(0).Replace(",", ".")
         ' Commas become dots so comma-decimal text is a valid STEP real.
         IFC.Add(String.Format("#{0}=IFCCARTESIANPOINT(({1},{2},{3}));", ID, cartesianPts(0).Replace(",", "."),
                               cartesianPts(1).Replace(",", "."), cartesianPts(2).Replace(",", ".")))
@@ -720,7 +719,7 @@ Friend Class Metodos
             face.Add(coordenadas(Modelo3D.Indices(i + 0) - 1))
             face.Add(coordenadas(Modelo3D.Indices(i + 1) - 1))
             face.Add(coordenadas(Modelo3D.Indices(i + 2) - 1))
-            faces.Add(String.Format("{0}", ifcface(face)))
+            faces.Add(ifcface(face))
         Next
 
         IFC.Add(String.Format("#{0}=IFCCLOSEDSHELL(({1}));", ID_Aux, String.Join(",", faces)))
@@ -965,7 +964,7 @@ Friend Class Metodos
         ' parents are appended after their children. This sort restores ascending order, e.g.
         ' "#105=..." ahead of "#106=...". Every line present at this point must be an entity line,
         ' which is why Header and Foot run only afterwards.
-        IFC = IFC.OrderBy(Function(q) Integer.Parse(CStr(Convert.ToInt32(q.Split("="c).First)))).ToList
+        IFC = IFC.OrderBy(Function(q) Convert.ToInt32(q.Split("="c).First)).ToList
         For w As Integer = 0 To IFC.Count - 1
             ' Puts the "#" back on every sorted line.
             IFC(w) = IFC(w).Insert(0, "#")

@@ -18,7 +18,7 @@ Module ModuloSave
     ''' </summary>
     Public Sub SalvarDados(ByVal FullFileName As String, ClaseInfoIFC As ClasseInfoSave)
 
-        Dim XMLData As New XmlTextWriter(String.Format("{0}", FullFileName), System.Text.Encoding.UTF8)
+        Dim XMLData As New XmlTextWriter(FullFileName, System.Text.Encoding.UTF8)
         XMLData.Formatting = Formatting.Indented
 
         XMLData.WriteStartDocument()
