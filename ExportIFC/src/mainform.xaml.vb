@@ -518,17 +518,17 @@ Class MainForm
                 RemoverEventos()
                 Dim Save As ClasseInfoSave = ModuloSave.LeituraDados(OpenFile.FileName)
                 'Imports StackPropertiesIFC---------------------------------------------------------------------------------------------------------
-                CType(CType(StackPropertiesIFC.Children(0), Linha).CmbValor, ComboBox).SelectedIndex = CInt(Save.IFCFormat)
-                CType(CType(StackPropertiesIFC.Children(1), Linha).TxtValor, TextBox).Text = Save.IFCProject
-                CType(CType(StackPropertiesIFC.Children(2), Linha).TxtValor, TextBox).Text = Save.IFCProjectDescription
-                CType(CType(StackPropertiesIFC.Children(3), Linha).TxtValor, TextBox).Text = Save.IFCSite
-                CType(CType(StackPropertiesIFC.Children(4), Linha).TxtValor, TextBox).Text = Save.IFCSiteDescription
-                CType(CType(StackPropertiesIFC.Children(5), Linha).TxtValor, TextBox).Text = Save.IFCBuilding
-                CType(CType(StackPropertiesIFC.Children(6), Linha).TxtValor, TextBox).Text = Save.IFCBuildingDescrption
-                CType(CType(StackPropertiesIFC.Children(7), Linha).TxtValor, TextBox).Text = Save.IFCBuildingStorey
-                CType(CType(StackPropertiesIFC.Children(8), Linha).TxtValor, TextBox).Text = Save.IFCBuildingStoreyDescrption
+                CType(StackPropertiesIFC.Children(0), Linha).CmbValor.SelectedIndex = CInt(Save.IFCFormat)
+                CType(StackPropertiesIFC.Children(1), Linha).TxtValor.Text = Save.IFCProject
+                CType(StackPropertiesIFC.Children(2), Linha).TxtValor.Text = Save.IFCProjectDescription
+                CType(StackPropertiesIFC.Children(3), Linha).TxtValor.Text = Save.IFCSite
+                CType(StackPropertiesIFC.Children(4), Linha).TxtValor.Text = Save.IFCSiteDescription
+                CType(StackPropertiesIFC.Children(5), Linha).TxtValor.Text = Save.IFCBuilding
+                CType(StackPropertiesIFC.Children(6), Linha).TxtValor.Text = Save.IFCBuildingDescrption
+                CType(StackPropertiesIFC.Children(7), Linha).TxtValor.Text = Save.IFCBuildingStorey
+                CType(StackPropertiesIFC.Children(8), Linha).TxtValor.Text = Save.IFCBuildingStoreyDescrption
                 'NomeAbaPropriedades---------------------------------------------------------------------------------------------------------
-                CType(CType(GridProp.Children(0), Linha).TxtValor, TextBox).Text = Save.IFCTabName
+                CType(GridProp.Children(0), Linha).TxtValor.Text = Save.IFCTabName
 
                 'Import Propriedades Padrões-------------------------------------------------------------------------------------------------
                 For Each Item As TreeViewItem In StackProp.Children
@@ -642,7 +642,7 @@ Class MainForm
                 Dim Orig As ClasseInfoSave.IFCOrigem = Nothing
                 If CheckDefinePonto.IsChecked Then Orig = New ClasseInfoSave.IFCOrigem With {.X = lblPosX.Text, .Y = lblPosY.Text, .Z = lblPosZ.Text, .Filter = cmbFiltro.Text}
                 'Coleta Todos os Dados a serem exportados
-                Dim ClasseSalva As ClasseInfoSave = New ClasseInfoSave With {.IFCFormat = CType(CType(StackPropertiesIFC.Children(0), Linha).CmbValor, ComboBox).SelectedIndex, .IFCProject = CType(CType(StackPropertiesIFC.Children(1), Linha).TxtValor, TextBox).Text, .IFCProjectDescription = CType(CType(StackPropertiesIFC.Children(2), Linha).TxtValor, TextBox).Text, .IFCSite = CType(CType(StackPropertiesIFC.Children(3), Linha).TxtValor, TextBox).Text, .IFCSiteDescription = CType(CType(StackPropertiesIFC.Children(4), Linha).TxtValor, TextBox).Text, .IFCBuilding = CType(CType(StackPropertiesIFC.Children(5), Linha).TxtValor, TextBox).Text, .IFCBuildingDescrption = CType(CType(StackPropertiesIFC.Children(6), Linha).TxtValor, TextBox).Text, .IFCBuildingStorey = CType(CType(StackPropertiesIFC.Children(7), Linha).TxtValor, TextBox).Text, .IFCBuildingStoreyDescrption = CType(CType(StackPropertiesIFC.Children(8), Linha).TxtValor, TextBox).Text, .IncludeBuildingStorey = CheckIncludeBuildingStorey.IsChecked, .IFCPropertiesStandard = ListPropStandard, .IFCPropertiesCustom = ListPropCustom, .IFCTabName = CType(CType(GridProp.Children(0), Linha).TxtValor, TextBox).Text, .IFCTransform = Trans, .IFCAssemblyOrigem = Orig, .IncludeHiden = CheckHidden.IsChecked, .IncludePhanton = CheckPhanton.IsChecked, .IncludeReference = CheckReference.IsChecked, .IncludeSurface = CheckWorkSurface.IsChecked, .IncludeMaterialLayer = CheckMaterialLayer.IsChecked, .Tolerance = CType(txtToleranceConversion.Text.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator), Double), .ConversionType = cmbColorsModel.Text, .Resolution = cmbResolution.Text}
+                Dim ClasseSalva As ClasseInfoSave = New ClasseInfoSave With {.IFCFormat = CType(StackPropertiesIFC.Children(0), Linha).CmbValor.SelectedIndex, .IFCProject = CType(StackPropertiesIFC.Children(1), Linha).TxtValor.Text, .IFCProjectDescription = CType(StackPropertiesIFC.Children(2), Linha).TxtValor.Text, .IFCSite = CType(StackPropertiesIFC.Children(3), Linha).TxtValor.Text, .IFCSiteDescription = CType(StackPropertiesIFC.Children(4), Linha).TxtValor.Text, .IFCBuilding = CType(StackPropertiesIFC.Children(5), Linha).TxtValor.Text, .IFCBuildingDescrption = CType(StackPropertiesIFC.Children(6), Linha).TxtValor.Text, .IFCBuildingStorey = CType(StackPropertiesIFC.Children(7), Linha).TxtValor.Text, .IFCBuildingStoreyDescrption = CType(StackPropertiesIFC.Children(8), Linha).TxtValor.Text, .IncludeBuildingStorey = CheckIncludeBuildingStorey.IsChecked, .IFCPropertiesStandard = ListPropStandard, .IFCPropertiesCustom = ListPropCustom, .IFCTabName = CType(GridProp.Children(0), Linha).TxtValor.Text, .IFCTransform = Trans, .IFCAssemblyOrigem = Orig, .IncludeHiden = CheckHidden.IsChecked, .IncludePhanton = CheckPhanton.IsChecked, .IncludeReference = CheckReference.IsChecked, .IncludeSurface = CheckWorkSurface.IsChecked, .IncludeMaterialLayer = CheckMaterialLayer.IsChecked, .Tolerance = CType(txtToleranceConversion.Text.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator), Double), .ConversionType = cmbColorsModel.Text, .Resolution = cmbResolution.Text}
                 'Envia salva para o serizalizador
                 ModuloSave.SalvarDados(SaveFile.FileName, ClasseSalva)
             End If
